@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="requestpasswordssearch.aspx.vb" Inherits="passwords_shared_requestpasswordssearch" EnableEventValidation="false" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="requestpasswordssearch.aspx.vb" Inherits="passwords_shared_requestpasswordssearch" EnableEventValidation="false" %>
 <%@ Register Assembly="Telerik.Web.UI" Namespace="Telerik.Web.UI" TagPrefix="telerik" %>
 
 <!DOCTYPE html>
@@ -85,7 +85,7 @@
                         <CommandItemSettings ExportToPdfText="Export to PDF" />
                         <Columns>
                             <telerik:GridTemplateColumn UniqueName="TreePath" HeaderText="Tree Path" DataField="TreePath" SortExpression="TreePath">
-                                <ItemTemplate><%#: ReturnTreePath(Eval("PasswordList"), Eval("TreePath"))%></ItemTemplate>
+                                <ItemTemplate><%# HttpUtility.HtmlEncode(ReturnTreePath(Eval("PasswordList"), Eval("TreePath")))%></ItemTemplate>
                             </telerik:GridTemplateColumn>
                             <telerik:GridBoundColumn UniqueName="Title" DataField="Title" HeaderText="Title" HtmlEncode="true" />
                             <telerik:GridBoundColumn UniqueName="UserName" DataField="UserName" HeaderText="UserName" HtmlEncode="true" />

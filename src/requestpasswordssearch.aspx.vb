@@ -2,7 +2,7 @@ Imports System.Web.UI
 Imports Telerik.Web.UI
 Imports Passwordstate
 
-Partial Class passwords_shared_requestpasswordssearch
+Partial Public Class passwords_shared_requestpasswordssearch
     Inherits System.Web.UI.Page
 
     Protected WithEvents litHead As System.Web.UI.WebControls.Literal

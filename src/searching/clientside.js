@@ -1,0 +1,1 @@
+// The client-side functions that the search page calls.

@@ -1,0 +1,15 @@
+#!/bin/sh
+# Builds the page, creates its database from schema.sql when absent, and serves the site folder $SITE (default src)
+# with fastcgi-mono-server4 behind nginx on 127.0.0.1:$PORT (default 8080). Stop it with: pkill -f "$SITE"
+set -e
+cd "$(dirname "$0")"
+PORT=${PORT:-8080}
+SITE=$(realpath "${SITE:-src}")
+RUN=$SITE/App_Data
+dotnet build src/App.vbproj -nologo -v q
+mkdir -p "$RUN"
+[ -f "$RUN/passwords.db" ] || sqlite3 "$RUN/passwords.db" < schema.sql
+sed "s|@PORT@|$PORT|; s|@FASTCGI@|$((PORT + 1))|; s|@SITE@|$SITE|; s|@RUN@|$RUN|g" nginx.conf > "$RUN/nginx.conf"
+PATH=$PWD/stubs:$PATH MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$SITE" /socket=tcp:127.0.0.1:$((PORT + 1)) > "$RUN/mono.log" 2>&1 &
+nginx -c "$RUN/nginx.conf"
+echo "http://127.0.0.1:$PORT/requestpasswordssearch.aspx"

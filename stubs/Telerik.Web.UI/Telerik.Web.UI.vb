@@ -1,0 +1,225 @@
+' Stand-in for the Telerik.Web.UI control library, which no registry serves: only the controls and members that the page uses, rendered as plain HTML.
+Public Class RadCodeBlock
+    Inherits PlaceHolder
+End Class
+
+Public Class RadScriptManager
+    Inherits ScriptManager
+End Class
+
+Public Class RadAjaxManager
+    Inherits Control
+End Class
+
+Public Class RadAjaxPanel
+    Inherits Panel
+End Class
+
+Public Class RadTextBox
+    Inherits TextBox
+End Class
+
+Public Class RadComboBoxItem
+    Public Property Text As String
+    Public Property Value As String
+    Public Property Enabled As Boolean = True
+End Class
+
+Public Class RadComboBoxSelectedIndexChangedEventArgs
+    Inherits EventArgs
+End Class
+
+<ParseChildren(True)>
+Public Class RadComboBox
+    Inherits WebControl
+    Implements IPostBackDataHandler
+
+    Public Event SelectedIndexChanged(sender As Object, e As RadComboBoxSelectedIndexChangedEventArgs)
+    Public ReadOnly Property Items As New List(Of RadComboBoxItem)
+    Public Property AutoPostBack As Boolean
+
+    ''' <summary>The value of the selected item; a value that no item has selects none, and "" is returned.</summary>
+    Public Property SelectedValue As String
+        Get
+            Return If(ViewState("SelectedValue"), "")
+        End Get
+        Set(value As String)
+            ViewState("SelectedValue") = If(Items.Any(Function(i) i.Value = value), value, Nothing)
+        End Set
+    End Property
+
+    Protected Overrides ReadOnly Property TagKey As HtmlTextWriterTag
+        Get
+            Return HtmlTextWriterTag.Select
+        End Get
+    End Property
+
+    Protected Overrides Sub AddAttributesToRender(w As HtmlTextWriter)
+        w.AddAttribute("name", UniqueID)
+        If AutoPostBack Then w.AddAttribute("onchange", "this.form.submit()")
+        MyBase.AddAttributesToRender(w)
+    End Sub
+
+    ' With none selected, the first item shows.
+    Protected Overrides Sub RenderContents(w As HtmlTextWriter)
+        Dim selected = Math.Max(0, Items.FindIndex(Function(i) i.Value = SelectedValue))
+        For n = 0 To Items.Count - 1
+            w.Write("<option value=""{0}""{1}{2}>{3}</option>", HttpUtility.HtmlAttributeEncode(Items(n).Value),
+                    If(n = selected, " selected", ""), If(Items(n).Enabled, "", " disabled"), HttpUtility.HtmlEncode(Items(n).Text))
+        Next
+    End Sub
+
+    Public Function LoadPostData(key As String, values As Collections.Specialized.NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
+        If values(key) = SelectedValue Then Return False
+        SelectedValue = values(key)
+        Return True
+    End Function
+
+    Public Sub RaisePostDataChangedEvent() Implements IPostBackDataHandler.RaisePostDataChangedEvent
+        RaiseEvent SelectedIndexChanged(Me, New RadComboBoxSelectedIndexChangedEventArgs())
+    End Sub
+End Class
+
+Public Class RadMenuItem
+    Public Property Text As String
+    Public Property Value As String
+End Class
+
+Public Class RadMenuEventArgs
+    Inherits EventArgs
+    Public Property Item As RadMenuItem
+End Class
+
+<ParseChildren(True)>
+Public Class RadContextMenu
+    Inherits WebControl
+
+    Public ReadOnly Property Items As New List(Of RadMenuItem)
+End Class
+
+Public Class GridNeedDataSourceEventArgs
+    Inherits EventArgs
+End Class
+
+Public Class GridColumn
+    Public Property UniqueName As String
+    Public Property HeaderText As String
+    Public Property DataField As String
+    Public Property SortExpression As String
+    Public Property Visible As Boolean = True
+End Class
+
+Public Class GridBoundColumn
+    Inherits GridColumn
+    Public Property HtmlEncode As Boolean
+End Class
+
+Public Class GridTemplateColumn
+    Inherits GridColumn
+    <TemplateContainer(GetType(GridItem))> Public Property ItemTemplate As ITemplate
+End Class
+
+''' <summary>The container of a template column's cell, with its row as the data item.</summary>
+Public Class GridItem
+    Inherits Control
+    Implements INamingContainer
+    Public Property DataItem As Object
+End Class
+
+Public Class GridCommandItemSettings
+    Public Property ExportToPdfText As String
+End Class
+
+Public Class GridTableView
+    Public Property DataKeyNames As String
+    Public Property ClientDataKeyNames As String
+    Public Property Width As String
+    Public Property AllowFilteringByColumn As Boolean
+    Public ReadOnly Property CommandItemSettings As New GridCommandItemSettings
+    Public ReadOnly Property Columns As New List(Of GridColumn)
+
+    Public Function GetColumn(uniqueName As String) As GridColumn
+        Return Columns.First(Function(c) c.UniqueName = uniqueName)
+    End Function
+End Class
+
+Public Class GridScrolling
+    Public Property AllowScroll As Boolean
+    Public Property UseStaticHeaders As Boolean
+End Class
+
+Public Class GridClientEvents
+    Public Property OnPopUpShowing As String
+End Class
+
+Public Class GridClientSettings
+    Public ReadOnly Property Scrolling As New GridScrolling
+    Public ReadOnly Property ClientEvents As New GridClientEvents
+End Class
+
+Public Class GridFilterMenu
+    Inherits RadContextMenu
+End Class
+
+''' <summary>Keeps no rows in view state: NeedDataSource is raised on Rebind and on any request on which no DataSource was set.</summary>
+<ParseChildren(True)>
+Public Class RadGrid
+    Inherits WebControl
+
+    Public Event NeedDataSource(sender As Object, e As GridNeedDataSourceEventArgs)
+    Public ReadOnly Property MasterTableView As New GridTableView
+    Public ReadOnly Property ClientSettings As New GridClientSettings
+    Public ReadOnly Property FilterMenu As New GridFilterMenu
+    Public Property DataSource As Object
+    Public Property AllowSorting As Boolean
+    Public Property AllowPaging As Boolean
+    Public Property PageSize As Integer = 10
+    Public Property CurrentPageIndex As Integer
+
+    Protected Overrides Function SaveViewState() As Object
+        Return New Object() {AllowPaging, PageSize, CurrentPageIndex}
+    End Function
+
+    Protected Overrides Sub LoadViewState(state As Object)
+        AllowPaging = state(0) : PageSize = state(1) : CurrentPageIndex = state(2)
+    End Sub
+
+    Public Sub Rebind()
+        RaiseEvent NeedDataSource(Me, New GridNeedDataSourceEventArgs())
+    End Sub
+
+    Protected Overrides Sub OnPreRender(e As EventArgs)
+        MyBase.OnPreRender(e)
+        If DataSource Is Nothing Then Rebind()
+    End Sub
+
+    Protected Overrides Sub Render(w As HtmlTextWriter)
+        Dim columns = MasterTableView.Columns.Where(Function(c) c.Visible).ToList()
+        Dim rows = New DataView(DataSource).Cast(Of DataRowView)()
+        If AllowPaging Then rows = rows.Skip(CurrentPageIndex * PageSize).Take(PageSize)
+        w.Write("<div id=""{0}"" class=""{1}""><table style=""width:{2}""><tr>", ClientID, CssClass, MasterTableView.Width)
+        For Each c In columns
+            w.Write("<th>{0}</th>", HttpUtility.HtmlEncode(c.HeaderText))
+        Next
+        w.Write("</tr>")
+        For Each row In rows
+            w.Write("<tr class=""rgRow"">")
+            For Each c In columns
+                w.Write("<td>")
+                If TypeOf c Is GridTemplateColumn Then
+                    Dim item As New GridItem With {.DataItem = row}
+                    CType(c, GridTemplateColumn).ItemTemplate.InstantiateIn(item)
+                    Controls.Add(item)
+                    item.DataBind()
+                    item.RenderControl(w)
+                Else
+                    Dim value As String = row(c.DataField).ToString()
+                    w.Write(If(CType(c, GridBoundColumn).HtmlEncode, HttpUtility.HtmlEncode(value), value))
+                End If
+                w.Write("</td>")
+            Next
+            w.Write("</tr>")
+        Next
+        w.Write("</table></div>")
+    End Sub
+End Class
