@@ -5,7 +5,7 @@ Public Class Sites
     Public Shared ReadOnly Root As String = Path.GetFullPath(AppDomain.CurrentDomain.BaseDirectory & "/../../../..")
     Public ReadOnly SignedIn As String = Start(8181)
     Public ReadOnly SignedOut As String = Start(8183, "<add key=""UserID"" value=""1"" />", "")
-    Public ReadOnly Passive As String = Start(8185, "False"" />", "True"" />", "</appSettings>",
+    Public ReadOnly Passive As String = Start(8185, "value=""False", "value=""True", "</appSettings>",
         "<add key=""RequestAccessTreePath"" value=""\Servers"" /><add key=""RequestAccessPasswordList"" value=""Databases"" /></appSettings>")
 
     ' Copies src to /tmp/site{port} with the text of web.config replaced pairwise.
