@@ -1,6 +1,5 @@
 #!/bin/sh
-# Builds the page, creates its database from schema.sql when absent, and serves the site folder $SITE (default src)
-# with fastcgi-mono-server4 behind nginx on 127.0.0.1:$PORT (default 8080). Stop it with: pkill -f "$SITE"
+# Builds, creates the database when absent, and serves $SITE (src) on 127.0.0.1:$PORT (8080). Stop: pkill -f "$SITE"
 set -e
 cd "$(dirname "$0")"
 PORT=${PORT:-8080}

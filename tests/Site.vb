@@ -2,40 +2,30 @@
 Public Class Sites
     Implements IDisposable
 
-    Public Shared ReadOnly Root As String = Path.GetFullPath(AppDomain.CurrentDomain.BaseDirectory & "/../../../..")
-    Public ReadOnly SignedIn As String = Start(8181)
-    Public ReadOnly SignedOut As String = Start(8183, "<add key=""UserID"" value=""1"" />", "")
-    Public ReadOnly Passive As String = Start(8185, "value=""False", "value=""True", "</appSettings>",
-        "<add key=""RequestAccessTreePath"" value=""\Servers"" /><add key=""RequestAccessPasswordList"" value=""Databases"" /></appSettings>")
+    Public Shared ReadOnly Root As String = IO.Path.GetFullPath(AppDomain.CurrentDomain.BaseDirectory & "/../../../..")
+    Public ReadOnly SignedIn As Integer = Start(8181, "")
+    Public ReadOnly SignedOut As Integer = Start(8183, "/""UserID""/d")
+    Public ReadOnly Passive As Integer = Start(8185, "s/value=""False/value=""True/; s|</appSettings>|<add key=""RequestAccessTreePath"" value=""\\Servers"" /><add key=""RequestAccessPasswordList"" value=""Databases"" />&|")
 
-    ' Copies src to /tmp/site{port} with the text of web.config replaced pairwise.
-    Private Shared Function Start(port As Integer, ParamArray replace() As String) As String
+    ' Copies src to /tmp/site{port}, with the sed script given run on its web.config.
+    Private Shared Function Start(port As Integer, sed As String) As Integer
         Dim site = "/tmp/site" & port
-        Run($"pkill -f {site}; rm -rf {site}; cp -r src {site}; rm -rf {site}/App_Data")
-        Dim config = File.ReadAllText(site & "/web.config")
-        For i = 0 To replace.Length - 2 Step 2
-            config = config.Replace(replace(i), replace(i + 1))
-        Next
-        File.WriteAllText(site & "/web.config", config)
-        Run($"SITE={site} PORT={port} ./start.sh >/dev/null")
-        Sql(site, "INSERT INTO PasswordLists VALUES (1, 'Web', '\'), (2, 'Databases', '\Servers'), (3, 'Mail', '\Servers\Linux');
+        Run($"pkill -f {site}; rm -rf {site}; cp -r src {site}; rm -rf {site}/App_Data; sed -i '{sed}' {site}/web.config; SITE={site} PORT={port} ./start.sh >/dev/null")
+        Sql(port, "INSERT INTO PasswordLists VALUES (1, 'Web', '\'), (2, 'Databases', '\Servers'), (3, 'Mail', '\Servers\Linux');
             INSERT INTO Passwords VALUES (1, 1, 'Intranet', 'admin', 'Web server'), (2, 1, 'Router', NULL, ''), (3, 3, 'Mailbox', 'postmaster', 'Mail''s [box] 100%');
             WITH RECURSIVE n(i) AS (SELECT 1 UNION ALL SELECT i + 1 FROM n WHERE i < 20)
             INSERT INTO Passwords (PasswordListID, Title, UserName, Description) SELECT 2, printf('db%02d', i), 'sa', 'Database ' || i FROM n;")
-        Dim url = $"http://127.0.0.1:{port}/"
         For i = 1 To 120
             Try
-                Call New Browser(url).Open()
-                Return url
+                If New Browser(port).Status <> 502 Then Return port
             Catch ex As AggregateException
-                Threading.Thread.Sleep(500)
             End Try
+            Threading.Thread.Sleep(500)
         Next
     End Function
 
-    ''' <summary>Runs SQL on the database of the site at the address or folder given, and returns what sqlite3 prints.</summary>
-    Public Shared Function Sql(site As String, text As String) As String
-        Return Run($"sqlite3 /tmp/site{Regex.Match(site, "\d{4}").Value}/App_Data/passwords.db <<'END'{vbLf}{text}{vbLf}END").Trim()
+    Public Shared Function Sql(port As Integer, text As String) As String
+        Return Run($"sqlite3 /tmp/site{port}/App_Data/passwords.db <<'END'{vbLf}{text}{vbLf}END").Trim()
     End Function
 
     Public Shared Function Run(command As String) As String
@@ -50,20 +40,16 @@ Public Class Sites
     End Sub
 End Class
 
-<CollectionDefinition("Sites")>
-Public Class SitesCollection
-    Implements ICollectionFixture(Of Sites)
-End Class
-
-''' <summary>A browser session: keeps its cookie, and posts the page's form back as a browser does.</summary>
+''' <summary>A browser session on the page: keeps its cookie, and posts the form back as a browser does.</summary>
 Public Class Browser
     Private ReadOnly Client As HttpClient
     Public Status As Integer
     Public Page As String
 
-    Public Sub New(site As String)
-        Client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri(site)}
+    Public Sub New(port As Integer)
+        Client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri($"http://127.0.0.1:{port}/")}
         Client.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 Chrome/120.0")
+        Open()
     End Sub
 
     Public Function Open(Optional path As String = "requestpasswordssearch.aspx", Optional form As Dictionary(Of String, String) = Nothing) As String
@@ -83,6 +69,10 @@ Public Class Browser
             form(fields(i)) = fields(i + 1)
         Next
         Return Open(, form)
+    End Function
+
+    Public Function Grid(argument As String, ParamArray fields() As String) As String
+        Return Post(fields.Concat({"__EVENTTARGET", "RadGrid1", "__EVENTARGUMENT", argument}).ToArray())
     End Function
 
     Public ReadOnly Property Rows As Integer

@@ -12,7 +12,7 @@ Namespace Passwordstate
             Return "<link href=""/styles/site.css"" rel=""stylesheet"" type=""text/css"" />"
         End Function
 
-        ''' <summary>Runs SQL on the site's database with the values bound to @p0, @p1, ... and returns the rows.</summary>
+        ''' <summary>Runs SQL on the site's database with the values as @p0, @p1, ...</summary>
         Friend Shared Function QueryDatabase(ByVal Sql As String, ByVal ParamArray Values() As Object) As DataTable
             Dim Settings = ConfigurationManager.ConnectionStrings("Passwords")
             Using Connection = DbProviderFactories.GetFactory(Settings.ProviderName).CreateConnection(), Command = Connection.CreateCommand()

@@ -1,6 +1,6 @@
 Namespace Passwordstate
     Public Class Password
-        ''' <summary>The password records whose list's tree path and name contain TreePath and PasswordList, and whose title, username or description contains Search (case-insensitive; an empty value matches all).</summary>
+        ''' <summary>The records whose list's tree path and name, and whose title, username or description, contain the values given.</summary>
         Public Shared Function QueryPasswords_RequestPasswordsSearch(ByVal TreePath As String, ByVal PasswordList As String, ByVal Search As String) As DataTable
             Return Common.QueryDatabase("SELECT p.PasswordListID, p.PasswordID, l.TreePath, l.PasswordList, p.Title, p.UserName, p.Description " &
                 "FROM Passwords p JOIN PasswordLists l ON l.PasswordListID = p.PasswordListID " &

@@ -18,3 +18,5 @@ function ClearAllTextBoxes(scope) {
 }
 
 function HideClearButton() { document.getElementById('ClearButton').style.display = 'none'; }
+
+function displayPopupMessage(text) { alert(text); }

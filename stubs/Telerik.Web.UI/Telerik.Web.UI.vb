@@ -38,7 +38,7 @@ Public Class RadComboBox
     Public ReadOnly Property Items As New List(Of RadComboBoxItem)
     Public Property AutoPostBack As Boolean
 
-    ''' <summary>The value of the selected item; a value that no item has selects none, and "" is returned.</summary>
+    ' A value that no item has selects none.
     Public Property SelectedValue As String
         Get
             Return If(ViewState("SelectedValue"), "")
@@ -119,7 +119,6 @@ Public Class GridTemplateColumn
     <TemplateContainer(GetType(GridItem))> Public Property ItemTemplate As ITemplate
 End Class
 
-''' <summary>The container of a template column's cell, with its row as the data item.</summary>
 Public Class GridItem
     Inherits Control
     Implements INamingContainer
@@ -161,10 +160,17 @@ Public Class GridFilterMenu
     Inherits RadContextMenu
 End Class
 
-''' <summary>Keeps no rows in view state: NeedDataSource is raised on Rebind and on any request on which no DataSource was set.</summary>
+' Keeps no rows: NeedDataSource is raised on Rebind and on any request without a DataSource. The filter row posts the filter back.
 <ParseChildren(True)>
 Public Class RadGrid
     Inherits WebControl
+    Implements IPostBackEventHandler
+
+    ' The filter functions that the grid applies, as RowFilter conditions on column {0} with the value quoted {1} or escaped for LIKE {2}.
+    Private Shared ReadOnly Filters As New Dictionary(Of String, String) From {
+        {"Contains", "LIKE '%{2}%'"}, {"DoesNotContain", "NOT LIKE '%{2}%'"}, {"StartsWith", "LIKE '{2}%'"}, {"EndsWith", "LIKE '%{2}'"},
+        {"EqualTo", "= '{1}'"}, {"NotEqualTo", "<> '{1}'"}, {"GreaterThan", "> '{1}'"}, {"LessThan", "< '{1}'"},
+        {"GreaterThanOrEqualTo", ">= '{1}'"}, {"LessThanOrEqualTo", "<= '{1}'"}}
 
     Public Event NeedDataSource(sender As Object, e As GridNeedDataSourceEventArgs)
     Public ReadOnly Property MasterTableView As New GridTableView
@@ -175,13 +181,31 @@ Public Class RadGrid
     Public Property AllowPaging As Boolean
     Public Property PageSize As Integer = 10
     Public Property CurrentPageIndex As Integer
+    Private Sort As String = ""
+
+    ' The menu offers more functions than the grid applies; the page removes those.
+    Public Sub New()
+        For Each name In {"NoFilter"}.Concat(Filters.Keys).Concat({"Between", "IsEmpty", "IsNull"})
+            FilterMenu.Items.Add(New RadMenuItem With {.Text = name})
+        Next
+    End Sub
 
     Protected Overrides Function SaveViewState() As Object
-        Return New Object() {AllowPaging, PageSize, CurrentPageIndex}
+        Return New Object() {AllowPaging, PageSize, CurrentPageIndex, Sort}
     End Function
 
     Protected Overrides Sub LoadViewState(state As Object)
-        AllowPaging = state(0) : PageSize = state(1) : CurrentPageIndex = state(2)
+        AllowPaging = state(0) : PageSize = state(1) : CurrentPageIndex = state(2) : Sort = state(3)
+    End Sub
+
+    ' Sort$field sorts ascending, then descending; Page$n shows page n; Filter goes back to the first page.
+    Public Sub RaisePostBackEvent(argument As String) Implements IPostBackEventHandler.RaisePostBackEvent
+        Dim parts = argument.Split("$"c)
+        If parts(0) = "Sort" Then
+            Sort = If(Sort = parts(1), parts(1) & " DESC", parts(1))
+        Else
+            CurrentPageIndex = If(parts(0) = "Page", parts(1), 0)
+        End If
     End Sub
 
     Public Sub Rebind()
@@ -193,15 +217,37 @@ Public Class RadGrid
         If DataSource Is Nothing Then Rebind()
     End Sub
 
+    Private Function Link(argument As String, text As String) As String
+        Return String.Format("<a href=""{0}"">{1}</a>", HttpUtility.HtmlAttributeEncode(Page.ClientScript.GetPostBackClientHyperlink(Me, argument)), HttpUtility.HtmlEncode(text))
+    End Function
+
     Protected Overrides Sub Render(w As HtmlTextWriter)
         Dim columns = MasterTableView.Columns.Where(Function(c) c.Visible).ToList()
-        Dim rows = New DataView(DataSource).Cast(Of DataRowView)()
+        Dim values = columns.Select(Function(c) If(Page.Request.Form(UniqueID & "$v" & c.UniqueName), "")).ToList()
+        Dim functions = columns.Select(Function(c) If(Page.Request.Form(UniqueID & "$f" & c.UniqueName), "NoFilter")).ToList()
+        Dim view As New DataView(DataSource) With {.Sort = Sort, .RowFilter = String.Join(" AND ", From i In Enumerable.Range(0, columns.Count)
+            Where values(i) <> "" AndAlso Filters.ContainsKey(functions(i))
+            Select String.Format("[{0}] " & Filters(functions(i)), columns(i).DataField, values(i).Replace("'", "''"), Regex.Replace(values(i).Replace("'", "''"), "[\[\]*%]", "[$0]")))}
+        Dim rows = view.Cast(Of DataRowView)()
         If AllowPaging Then rows = rows.Skip(CurrentPageIndex * PageSize).Take(PageSize)
         w.Write("<div id=""{0}"" class=""{1}""><table style=""width:{2}""><tr>", ClientID, CssClass, MasterTableView.Width)
         For Each c In columns
-            w.Write("<th>{0}</th>", HttpUtility.HtmlEncode(c.HeaderText))
+            w.Write("<th>{0}</th>", If(AllowSorting, Link("Sort$" & If(c.SortExpression, c.DataField), c.HeaderText), HttpUtility.HtmlEncode(c.HeaderText)))
         Next
         w.Write("</tr>")
+        If MasterTableView.AllowFilteringByColumn Then
+            Dim postBack = Page.ClientScript.GetPostBackEventReference(Me, "Filter")
+            w.Write("<tr>")
+            For i = 0 To columns.Count - 1
+                w.Write("<td><input type=""text"" name=""{0}$v{1}"" value=""{2}"" onkeydown=""if (event.keyCode == 13) {{ {3}; return false; }}"" /><select name=""{0}$f{1}"" onchange=""{3}"">",
+                        UniqueID, columns(i).UniqueName, HttpUtility.HtmlAttributeEncode(values(i)), HttpUtility.HtmlAttributeEncode(postBack))
+                For Each item In FilterMenu.Items
+                    w.Write("<option value=""{0}""{1}>{0}</option>", item.Text, If(item.Text = functions(i), " selected", ""))
+                Next
+                w.Write("</select></td>")
+            Next
+            w.Write("</tr>")
+        End If
         For Each row In rows
             w.Write("<tr class=""rgRow"">")
             For Each c In columns
@@ -220,6 +266,14 @@ Public Class RadGrid
             Next
             w.Write("</tr>")
         Next
-        w.Write("</table></div>")
+        w.Write("</table>")
+        If AllowPaging Then
+            w.Write("<div class=""rgPager"">")
+            For n = 0 To (view.Count - 1) \ PageSize
+                w.Write(If(n = CurrentPageIndex, "<span>" & (n + 1) & "</span> ", Link("Page$" & n, n + 1) & " "))
+            Next
+            w.Write("</div>")
+        End If
+        w.Write("</div>")
     End Sub
 End Class
