@@ -1,5 +1,5 @@
 <%@ Application Language="VB" %>
-<%-- Stand-in for the sign-in of the full program, which fills the session: copies every appSettings entry of web.config into a new session. --%>
+<%-- Stand-in for the sign-in that fills the session: copies the appSettings of web.config into each new session. --%>
 <script runat="server">
     Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
         For Each Key As String In System.Web.Configuration.WebConfigurationManager.AppSettings

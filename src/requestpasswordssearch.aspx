@@ -81,7 +81,7 @@
             <div style="text-align:left;">
                 <telerik:RadGrid ID="RadGrid1" runat="server" CssClass="RadGrid" CellSpacing="0" Skin="Silk" GridLines="None" 
                     AllowFilteringByColumn="True" AllowPaging="True" AllowSorting="True" EnableLinqExpressions="false" AutoGenerateColumns="False">
-                    <MasterTableView DataKeyNames="PasswordListID,PasswordID" ClientDataKeyNames="PasswordListID,PasswordID" Width="100%" AllowFilteringByColumn="True">
+                    <MasterTableView DataKeyNames="PasswordListID,PasswordID" ClientDataKeyNames="PasswordListID,PasswordID,Title,Description,PasswordList" Width="100%" AllowFilteringByColumn="True">
                         <CommandItemSettings ExportToPdfText="Export to PDF" />
                         <Columns>
                             <telerik:GridTemplateColumn UniqueName="TreePath" HeaderText="Tree Path" DataField="TreePath" SortExpression="TreePath">
@@ -94,9 +94,15 @@
                     </MasterTableView>
                     <ClientSettings>
                         <Scrolling AllowScroll="True" UseStaticHeaders="True"  />                
-                        <ClientEvents OnPopUpShowing="popUpShowing" />
+                        <ClientEvents OnPopUpShowing="popUpShowing" OnRowContextMenu="OnRowContextMenu" />
                     </ClientSettings>
                 </telerik:RadGrid>
+                <telerik:RadContextMenu ID="RadMenu1" runat="server" OnItemClick="RadMenu1_ItemClick">
+                    <Items>
+                        <telerik:RadMenuItem Text="Request Access to Password List" />
+                        <telerik:RadMenuItem Text="Request Access to Password Record" />
+                    </Items>
+                </telerik:RadContextMenu>
             </div>    
             
             <span id="GridActions" runat="server">

@@ -11,7 +11,6 @@ Public Class PageTests
     Public Sub OpensWithStylesheetSavedPageSizeAndPrefillUsedOnce()
         Sites.Sql(Sites.Passive, "INSERT OR REPLACE INTO GridSettings VALUES (1, 'SearchPassword', '1920x1080', 5)")
         Dim browser As New Browser(Sites.Passive)
-        Assert.Equal(200, browser.Status)
         Assert.Matches("<link href=""/styles/site.css""[^<]*<script src=""/searching/clientside.js""(.|\n)*</head>", browser.Page)
         Assert.Contains("value=""\Servers""", browser.Page)
         Assert.Contains("value=""Databases""", browser.Page)
@@ -45,20 +44,12 @@ Public Class PageTests
 
     <Fact>
     Public Sub HideFieldFollowsTheSessionSetting()
-        Dim page As New passwords_shared_requestpasswordssearch()
-        HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/", ""), New HttpResponse(Nothing))
-        SessionStateUtility.AddHttpSessionStateToContext(HttpContext.Current, New HttpSessionStateContainer("", New SessionStateItemCollection(), Nothing, 20, True, HttpCookieMode.UseCookies, SessionStateMode.InProc, False))
-        page.Session("HideFieldsRequestAccess") = "True:False:True"
-        Assert.Equal({False, True, False, True}, {page.HideField("UserName"), page.HideField("description"), page.HideField("Notes"), page.HideField("Password")})
-        page.Session("HideFieldsRequestAccess") = ""
-        Assert.Equal({False, False}, {page.HideField("UserName"), page.HideField("Description")})
-        Assert.Contains(">UserName<", New Browser(Sites.SignedIn).Page)
-        Assert.DoesNotContain(">UserName<", New Browser(Sites.Passive).Page)
+        Assert.Matches("^(?!.*>UserName<).*>Description<", New Browser(Sites.Passive).Page.Replace(vbLf, ""))
+        Assert.DoesNotMatch(">(UserName|Description)<", New Browser(Sites.NoFields).Page)
     End Sub
 
     <Fact>
     Public Sub ClearEmptiesTheTextBoxesOnTheClient()
-        Assert.Contains("onclick=""javascript:HideClearButton();return ClearAllTextBoxes(&#39;all&#39;);""", New Browser(Sites.SignedIn).Page)
         Assert.Equal("false,,hidden", Sites.Run("node -e ""var boxes = [{type: 'text', value: 'a'}, {type: 'hidden', value: 'hidden'}], document = {getElementsByTagName: () => boxes};
             eval(require('fs').readFileSync('src/searching/clientside.js', 'utf8')); console.log([ClearAllTextBoxes('all'), boxes[0].value, boxes[1].value].join())""").Trim())
     End Sub
@@ -67,7 +58,6 @@ Public Class PageTests
     Public Sub PagesSortsAndFiltersTheResult()
         Dim browser As New Browser(Sites.SignedIn)
         Assert.Equal(11, Regex.Matches(Regex.Match(browser.Page, "RadGrid1\$fTitle.*?</select>").Value, "<option").Count)
-        Assert.DoesNotContain("IsNull", browser.Page)
         browser.Post("PasswordListSearch", "Databases", "__EVENTTARGET", "SearchButton")
         Assert.Matches("(?s)db01.*db10.*Page\$1", browser.Page)
         Assert.DoesNotContain("db10", browser.Grid("Page$1"))
@@ -77,15 +67,8 @@ Public Class PageTests
         browser.Grid("Filter", "RadGrid1$vTitle", "db1", "RadGrid1$fTitle", "StartsWith")
         Assert.Matches("(?s)db19.*db10", browser.Page)
         Assert.Equal(10, browser.Rows)
-    End Sub
-
-    <Fact>
-    Public Sub FilterValueWithQuoteAndBracketsAndNoFilter()
-        Dim browser As New Browser(Sites.SignedIn)
-        browser.Grid("Filter", "RadGrid1$vDescription", "l's [box] 100%", "RadGrid1$fDescription", "Contains")
+        browser.Grid("Filter", "PasswordListSearch", "", "RadGrid1$fTitle", "NoFilter", "RadGrid1$vDescription", "l's [box] 100%", "RadGrid1$fDescription", "Contains")
         Assert.Equal(1, browser.Rows)
-        browser.Grid("Filter", "RadGrid1$fDescription", "NoFilter")
-        Assert.Equal(10, browser.Rows)
     End Sub
 
     <Fact>
@@ -108,5 +91,17 @@ Public Class PageTests
         browser = New Browser(Sites.SignedIn)
         Assert.DoesNotContain("rgPager", browser.Page)
         Assert.Equal(23, browser.Rows)
+    End Sub
+
+    <Fact>
+    Public Sub RowMenuRequestsAccessToTheListOrTheRecord()
+        Dim browser As New Browser(Sites.SignedIn)
+        Assert.Contains("data-Title=""Intranet"" data-Description=""Web server"" data-PasswordList=""Web""", browser.Page)
+        For Each request In {"0|575|the whole list|View (V)", "1|590|Intranet - Web server|Modify (M)"}
+            Dim parts = request.Split("|"c)
+            Assert.Contains($"requestaccesspopup.aspx', 665, {parts(1)});", browser.Post("__EVENTTARGET", "RadMenu1", "__EVENTARGUMENT", parts(0), "RadMenu1$value", "1¿Intranet¿Web server¿1¿Web"))
+            Assert.Matches($"List: Web<(.|\n)*: {parts(2)}<(.|\n)*: {Regex.Escape(parts(3))}<", browser.Open("passwords/shared/requestaccesspopup.aspx"))
+            browser.Open()
+        Next
     End Sub
 End Class

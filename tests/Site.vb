@@ -5,9 +5,10 @@ Public Class Sites
     Public Shared ReadOnly Root As String = IO.Path.GetFullPath(AppDomain.CurrentDomain.BaseDirectory & "/../../../..")
     Public ReadOnly SignedIn As Integer = Start(8181, "")
     Public ReadOnly SignedOut As Integer = Start(8183, "/""UserID""/d")
+    Public ReadOnly NoFields As Integer = Start(8187, "s/False:False:False//")
     Public ReadOnly Passive As Integer = Start(8185, "s/value=""False/value=""True/; s|</appSettings>|<add key=""RequestAccessTreePath"" value=""\\Servers"" /><add key=""RequestAccessPasswordList"" value=""Databases"" />&|")
 
-    ' Copies src to /tmp/site{port}, with the sed script given run on its web.config.
+    ' Serves a copy of src, with the sed script run on its web.config.
     Private Shared Function Start(port As Integer, sed As String) As Integer
         Dim site = "/tmp/site" & port
         Run($"pkill -f {site}; rm -rf {site}; cp -r src {site}; rm -rf {site}/App_Data; sed -i '{sed}' {site}/web.config; SITE={site} PORT={port} ./start.sh >/dev/null")
@@ -40,7 +41,7 @@ Public Class Sites
     End Sub
 End Class
 
-''' <summary>A browser session on the page: keeps its cookie, and posts the form back as a browser does.</summary>
+''' <summary>A browser session on the page.</summary>
 Public Class Browser
     Private ReadOnly Client As HttpClient
     Public Status As Integer
@@ -59,7 +60,7 @@ Public Class Browser
         Return Page
     End Function
 
-    ''' <summary>Posts the form with its inputs' values and its lists' selected options, and with the names and values given in pairs.</summary>
+    ''' <summary>Posts the form as shown, with the names and values given in pairs.</summary>
     Public Function Post(ParamArray fields() As String) As String
         Dim form As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Page, "<input [^>]*name=""([^""]+)""[^>]*? value=""([^""]*)""|<select name=""([^""]+)"".*?<option value=""([^""]*)"" selected", RegexOptions.Singleline)
@@ -75,9 +76,7 @@ Public Class Browser
         Return Post(fields.Concat({"__EVENTTARGET", "RadGrid1", "__EVENTARGUMENT", argument}).ToArray())
     End Function
 
-    Public ReadOnly Property Rows As Integer
-        Get
-            Return Regex.Matches(Page, "<tr class=""rgRow""").Count
-        End Get
-    End Property
+    Public Function Rows() As Integer
+        Return Regex.Matches(Page, "<tr class=""rgRow""").Count
+    End Function
 End Class

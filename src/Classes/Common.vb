@@ -9,7 +9,7 @@ Namespace Passwordstate
         End Sub
 
         Public Shared Function ReturnCSSStyling() As String
-            Return "<link href=""/styles/site.css"" rel=""stylesheet"" type=""text/css"" />"
+            Return "<link href=""/styles/site.css"" rel=""stylesheet"" />"
         End Function
 
         ''' <summary>Runs SQL on the site's database with the values as @p0, @p1, ...</summary>

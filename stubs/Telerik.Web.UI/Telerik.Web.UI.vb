@@ -48,25 +48,15 @@ Public Class RadComboBox
         End Set
     End Property
 
-    Protected Overrides ReadOnly Property TagKey As HtmlTextWriterTag
-        Get
-            Return HtmlTextWriterTag.Select
-        End Get
-    End Property
-
-    Protected Overrides Sub AddAttributesToRender(w As HtmlTextWriter)
-        w.AddAttribute("name", UniqueID)
-        If AutoPostBack Then w.AddAttribute("onchange", "this.form.submit()")
-        MyBase.AddAttributesToRender(w)
-    End Sub
-
     ' With none selected, the first item shows.
-    Protected Overrides Sub RenderContents(w As HtmlTextWriter)
+    Protected Overrides Sub Render(w As HtmlTextWriter)
         Dim selected = Math.Max(0, Items.FindIndex(Function(i) i.Value = SelectedValue))
+        w.Write("<select name=""{0}"" style=""width:{1}""{2}{3}>", UniqueID, Width, If(Enabled, "", " disabled"), If(AutoPostBack, " onchange=""this.form.submit()""", ""))
         For n = 0 To Items.Count - 1
-            w.Write("<option value=""{0}""{1}{2}>{3}</option>", HttpUtility.HtmlAttributeEncode(Items(n).Value),
-                    If(n = selected, " selected", ""), If(Items(n).Enabled, "", " disabled"), HttpUtility.HtmlEncode(Items(n).Text))
+            w.Write("<option value=""{0}""{1}{2}>{3}</option>", HtmlAttributeEncode(Items(n).Value),
+                    If(n = selected, " selected", ""), If(Items(n).Enabled, "", " disabled"), HtmlEncode(Items(n).Text))
         Next
+        w.Write("</select>")
     End Sub
 
     Public Function LoadPostData(key As String, values As Collections.Specialized.NameValueCollection) As Boolean Implements IPostBackDataHandler.LoadPostData
@@ -90,11 +80,28 @@ Public Class RadMenuEventArgs
     Public Property Item As RadMenuItem
 End Class
 
+' Hidden until the client shows it; a click on an item raises ItemClick with the value that the client put into the menu.
 <ParseChildren(True)>
 Public Class RadContextMenu
     Inherits WebControl
+    Implements IPostBackEventHandler
 
+    Public Event ItemClick(sender As Object, e As RadMenuEventArgs)
     Public ReadOnly Property Items As New List(Of RadMenuItem)
+
+    Protected Overrides Sub Render(w As HtmlTextWriter)
+        w.Write("<div id=""{0}"" style=""display:none;position:absolute;background:#fff""><input type=""hidden"" name=""{1}$value"" />", ClientID, UniqueID)
+        For n = 0 To Items.Count - 1
+            w.Write("<a href=""{0}"">{1}</a><br />", Page.ClientScript.GetPostBackClientHyperlink(Me, n), HtmlEncode(Items(n).Text))
+        Next
+        w.Write("</div>")
+    End Sub
+
+    Public Sub RaisePostBackEvent(argument As String) Implements IPostBackEventHandler.RaisePostBackEvent
+        Dim item = Items(argument)
+        item.Value = Page.Request.Form(UniqueID & "$value")
+        RaiseEvent ItemClick(Me, New RadMenuEventArgs With {.Item = item})
+    End Sub
 End Class
 
 Public Class GridNeedDataSourceEventArgs
@@ -116,7 +123,7 @@ End Class
 
 Public Class GridTemplateColumn
     Inherits GridColumn
-    <TemplateContainer(GetType(GridItem))> Public Property ItemTemplate As ITemplate
+    Public Property ItemTemplate As ITemplate
 End Class
 
 Public Class GridItem
@@ -149,6 +156,7 @@ End Class
 
 Public Class GridClientEvents
     Public Property OnPopUpShowing As String
+    Public Property OnRowContextMenu As String
 End Class
 
 Public Class GridClientSettings
@@ -166,7 +174,7 @@ Public Class RadGrid
     Inherits WebControl
     Implements IPostBackEventHandler
 
-    ' The filter functions that the grid applies, as RowFilter conditions on column {0} with the value quoted {1} or escaped for LIKE {2}.
+    ' RowFilter conditions on a column, with the value quoted {1} or escaped for LIKE {2}.
     Private Shared ReadOnly Filters As New Dictionary(Of String, String) From {
         {"Contains", "LIKE '%{2}%'"}, {"DoesNotContain", "NOT LIKE '%{2}%'"}, {"StartsWith", "LIKE '{2}%'"}, {"EndsWith", "LIKE '%{2}'"},
         {"EqualTo", "= '{1}'"}, {"NotEqualTo", "<> '{1}'"}, {"GreaterThan", "> '{1}'"}, {"LessThan", "< '{1}'"},
@@ -198,7 +206,7 @@ Public Class RadGrid
         AllowPaging = state(0) : PageSize = state(1) : CurrentPageIndex = state(2) : Sort = state(3)
     End Sub
 
-    ' Sort$field sorts ascending, then descending; Page$n shows page n; Filter goes back to the first page.
+    ' Sort$field: ascending, then descending. Page$n. Filter: back to the first page.
     Public Sub RaisePostBackEvent(argument As String) Implements IPostBackEventHandler.RaisePostBackEvent
         Dim parts = argument.Split("$"c)
         If parts(0) = "Sort" Then
@@ -218,7 +226,7 @@ Public Class RadGrid
     End Sub
 
     Private Function Link(argument As String, text As String) As String
-        Return String.Format("<a href=""{0}"">{1}</a>", HttpUtility.HtmlAttributeEncode(Page.ClientScript.GetPostBackClientHyperlink(Me, argument)), HttpUtility.HtmlEncode(text))
+        Return String.Format("<a href=""{0}"">{1}</a>", HtmlAttributeEncode(Page.ClientScript.GetPostBackClientHyperlink(Me, argument)), HtmlEncode(text))
     End Function
 
     Protected Overrides Sub Render(w As HtmlTextWriter)
@@ -232,15 +240,15 @@ Public Class RadGrid
         If AllowPaging Then rows = rows.Skip(CurrentPageIndex * PageSize).Take(PageSize)
         w.Write("<div id=""{0}"" class=""{1}""><table style=""width:{2}""><tr>", ClientID, CssClass, MasterTableView.Width)
         For Each c In columns
-            w.Write("<th>{0}</th>", If(AllowSorting, Link("Sort$" & If(c.SortExpression, c.DataField), c.HeaderText), HttpUtility.HtmlEncode(c.HeaderText)))
+            w.Write("<th>{0}</th>", If(AllowSorting, Link("Sort$" & If(c.SortExpression, c.DataField), c.HeaderText), HtmlEncode(c.HeaderText)))
         Next
         w.Write("</tr>")
         If MasterTableView.AllowFilteringByColumn Then
             Dim postBack = Page.ClientScript.GetPostBackEventReference(Me, "Filter")
             w.Write("<tr>")
             For i = 0 To columns.Count - 1
-                w.Write("<td><input type=""text"" name=""{0}$v{1}"" value=""{2}"" onkeydown=""if (event.keyCode == 13) {{ {3}; return false; }}"" /><select name=""{0}$f{1}"" onchange=""{3}"">",
-                        UniqueID, columns(i).UniqueName, HttpUtility.HtmlAttributeEncode(values(i)), HttpUtility.HtmlAttributeEncode(postBack))
+                w.Write("<td><input type=""text"" name=""{0}$v{1}"" value=""{2}"" /><select name=""{0}$f{1}"" onchange=""{3}"">",
+                        UniqueID, columns(i).UniqueName, HtmlAttributeEncode(values(i)), HtmlAttributeEncode(postBack))
                 For Each item In FilterMenu.Items
                     w.Write("<option value=""{0}""{1}>{0}</option>", item.Text, If(item.Text = functions(i), " selected", ""))
                 Next
@@ -249,7 +257,11 @@ Public Class RadGrid
             w.Write("</tr>")
         End If
         For Each row In rows
-            w.Write("<tr class=""rgRow"">")
+            w.Write("<tr class=""rgRow"" oncontextmenu=""return {0}(this, event)""", ClientSettings.ClientEvents.OnRowContextMenu)
+            For Each key In MasterTableView.ClientDataKeyNames.Split(","c)
+                w.Write(" data-{0}=""{1}""", key, HtmlAttributeEncode(row(key).ToString()))
+            Next
+            w.Write(">")
             For Each c In columns
                 w.Write("<td>")
                 If TypeOf c Is GridTemplateColumn Then
@@ -260,7 +272,7 @@ Public Class RadGrid
                     item.RenderControl(w)
                 Else
                     Dim value As String = row(c.DataField).ToString()
-                    w.Write(If(CType(c, GridBoundColumn).HtmlEncode, HttpUtility.HtmlEncode(value), value))
+                    w.Write(If(CType(c, GridBoundColumn).HtmlEncode, HtmlEncode(value), value))
                 End If
                 w.Write("</td>")
             Next
