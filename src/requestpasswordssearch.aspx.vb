@@ -50,7 +50,7 @@ Partial Public Class passwords_shared_requestpasswordssearch
     End Sub
 
     Protected Sub RadMenu1_ItemClick(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadMenuEventArgs)
-        Dim SelectedValue As String = e.Item.Value.ToString()
+        Dim SelectedValue As String = e.Item.Value
 
         Dim RequestAccessArray As String()
 
@@ -76,15 +76,11 @@ Partial Public Class passwords_shared_requestpasswordssearch
                 ' A PasswordID of "0" marks a request for the whole list rather than one record.
                 Session("RA_PasswordID") = "0"
 
-                Dim sScript As String
-                sScript = "top.openMyRadWindow('/passwords/shared/requestaccesspopup.aspx', 665, 575);"
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RequestPL", sScript.ToString(), True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RequestPL", "top.openMyRadWindow('/passwords/shared/requestaccesspopup.aspx', 665, 575);", True)
             Case "Request Access to Password Record"
                 Session("RA_Permissions") = "M"
 
-                Dim sScript As String
-                sScript = "top.openMyRadWindow('/passwords/shared/requestaccesspopup.aspx', 665, 590);"
-                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RequestP", sScript.ToString(), True)
+                ScriptManager.RegisterStartupScript(Me, Me.GetType(), "RequestP", "top.openMyRadWindow('/passwords/shared/requestaccesspopup.aspx', 665, 590);", True)
         End Select
     End Sub
 
@@ -105,10 +101,8 @@ Partial Public Class passwords_shared_requestpasswordssearch
     Protected Sub RadGrid1_NeedDataSource(source As Object, e As GridNeedDataSourceEventArgs) Handles RadGrid1.NeedDataSource
         SearchRecords()
 
-        Dim sScript As String
         ' Registered on every bind, so the spinner started by the Search button is always cleared.
-        sScript = "HideLoadingAnimation();"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "myJavaScript", sScript.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "myJavaScript", "HideLoadingAnimation();", True)
     End Sub
 
     Sub SearchRecords()
@@ -182,9 +176,7 @@ Partial Public Class passwords_shared_requestpasswordssearch
 
         GridActionsComboBox.SelectedValue = "Grid Layout Actions..."
 
-        Dim sScript As String
-        sScript = "displayPopupMessage('Grid Settings Successfully Saved.');"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", sScript.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", "displayPopupMessage('Grid Settings Successfully Saved.');", True)
     End Sub
 
     Private Sub SearchButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles SearchButton.Click
