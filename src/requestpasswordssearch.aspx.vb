@@ -106,9 +106,7 @@ Partial Public Class passwords_shared_requestpasswordssearch
     End Sub
 
     Sub SearchRecords()
-        Dim dt As DataTable = New DataTable()
-
-        dt = Password.QueryPasswords_RequestPasswordsSearch(TreePathSearch.Text, PasswordListSearch.Text, PasswordSearch.Text)
+        Dim dt As DataTable = Password.QueryPasswords_RequestPasswordsSearch(TreePathSearch.Text, PasswordListSearch.Text, PasswordSearch.Text)
 
         RadGrid1.DataSource = dt
 
